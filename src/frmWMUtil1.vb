@@ -9,6 +9,7 @@ Public Class frmWMUtil1
     Dim P As String = ChrW(&H22)
     Dim NumZBytes As Integer = 0
     Dim NumTotFiles As Integer = 0
+    Dim NumCleaned As Integer = 0
     Dim CleanFiles As Boolean = False
     Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
         Me.Close()
@@ -47,6 +48,7 @@ Public Class frmWMUtil1
             ' A missing value gives Nothing, and VB treats Nothing as equal to "", so the next
             ' test skips it.
             DBPath = CType(WinMailKey.GetValue("Store Root"), String)
+            WinMailKey.Close()
         End If
         If DBPath <> "" Then
             DBPath = Environment.ExpandEnvironmentVariables(DBPath)
@@ -163,6 +165,7 @@ Public Class frmWMUtil1
                     If CleanFiles = True Then '  We are looking for files without any bytes
                         Try
                             Kill(filename)
+                            NumCleaned += 1
                         Catch ex As Exception
                             Debug.WriteLine(ex.ToString)
                         End Try
@@ -183,13 +186,14 @@ Public Class frmWMUtil1
     Private Sub btnZeroes_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnZeroes.Click
         NumZBytes = 0
         NumTotFiles = 0
+        NumCleaned = 0
         CleanFiles = True
         Me.Cursor = Cursors.WaitCursor
         GetSubDirs(DBDir)
         Me.Cursor = Cursors.Default
         MessageBox.Show(NumTotFiles.ToString + " total files" + vbCrLf + NumZBytes.ToString + " zero byte files")
-        ' NumZBytes counts every zero-byte file found, including any whose Kill failed.
-        MessageBox.Show(NumZBytes.ToString() + " Cleaned")
+        ' NumCleaned counts only the zero-byte files whose Kill succeeded.
+        MessageBox.Show(NumCleaned.ToString() + " Cleaned")
     End Sub
 
     Private Sub btnXOut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnXOut.Click
@@ -213,24 +217,16 @@ Public Class frmWMUtil1
         MsgDir = Replace(MsgDir, "\", "\\")
         DBPath2 = Replace(DBPath2, "\", "\\") ' We have to replace all backslashes with double
         ' backslashes.  
-        Dim Buffer(Len(DBPath2)) As Byte ' Add 1 for final string terminating zero byte
-        For I = 0 To Len(DBPath2) - 1
-            ' Convert.ToByte throws for a character whose Asc code is outside 0 to 255. This runs
-            ' outside the Try.
-            Buffer(I) = Convert.ToByte(Asc(Mid(DBPath2, I + 1, 1)))
-        Next I
-        Buffer(I) = 0 ' Terminating zero byte
+        ' The ANSI bytes of the path, where a character may take more than one byte, and the
+        ' final string terminating zero byte
+        Dim Buffer() As Byte = System.Text.Encoding.Default.GetBytes(DBPath2 & ChrW(0))
         Ptr = Marshal.AllocHGlobal(UBound(Buffer) + 1) ' Now create a buffer in memory to hold 
         ' our string
         For I = 0 To UBound(Buffer)
             Marshal.WriteByte(Ptr, I, Buffer(I)) ' Copy string into our buffer 
         Next I
         ' now do the same thing to the message directory
-        Dim DirBuffer(Len(MsgDir)) As Byte
-        For I = 0 To Len(MsgDir) - 1
-            DirBuffer(I) = Convert.ToByte(Asc(Mid(MsgDir, I + 1, 1)))
-        Next I
-        DirBuffer(I) = 0
+        Dim DirBuffer() As Byte = System.Text.Encoding.Default.GetBytes(MsgDir & ChrW(0))
         Dir = Marshal.AllocHGlobal(UBound(DirBuffer) + 1)
         For I = 0 To UBound(DirBuffer)
             Marshal.WriteByte(Dir, I, DirBuffer(I))
@@ -245,6 +241,9 @@ Public Class frmWMUtil1
         Catch ex As Exception
             MessageBox.Show("Unable to access database." + vbCrLf + vbCrLf + ex.ToString(), "WMUtil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Cursor = Cursors.Default
+        Finally
+            Marshal.FreeHGlobal(Ptr)
+            Marshal.FreeHGlobal(Dir)
         End Try
     End Sub
     Public Sub XOutCallBackProcedure(ByVal IStatus As Integer)

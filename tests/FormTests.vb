@@ -169,6 +169,13 @@ Public Class FormTests
         Assert.Equal({"2 Stuck messages removed."}, Click(Form.btnXOut))
         Assert.False(Exists("Local Folders/Outbox/a.eml") Or Exists("Local Folders/Outbox/b.eml"))
         Assert.True(Exists("Local Folders/Inbox/c.eml") And Exists("Local Folders/Inbox/empty.eml"))
+        ' A store folder named in a non-Latin script
+        MakeFile("Почта/WindowsMail.MSMessageStore", "db")
+        MakeFile("Почта/Local Folders/Outbox/d.eml", "stuck")
+        SetStoreRoot(Root & "\Почта")
+        Open()
+        Assert.Equal({"1 Stuck messages removed."}, Click(Form.btnXOut))
+        Assert.False(Exists("Почта/Local Folders/Outbox/d.eml"))
     End Sub
 
     <Fact>
