@@ -6,7 +6,7 @@ Public Class frmWMUtil1
     Dim WMProcess() As Process
     Dim DBPath As String
     Dim DBDir As String
-    Dim P As String = ChrW(&H22)
+    Dim Quote As String = ControlChars.Quote
     Dim NumZBytes As Integer = 0
     Dim NumTotFiles As Integer = 0
     Dim NumCleaned As Integer = 0
@@ -100,9 +100,9 @@ Public Class frmWMUtil1
                             MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If
-        ' P holds a double quote, so paths with spaces stay one argument. The /b copy takes the
+        ' The quotes keep a path with spaces one argument. The /b copy takes the
         ' timestamp suffix, so each compaction leaves a separately named backup.
-        DBCompactCmd = "esentutl /d " + P + txtDBFile.Text + P + " /b " + P + txtDBFile.Text + "." + IAppend + P
+        DBCompactCmd = "esentutl /d " + Quote + txtDBFile.Text + Quote + " /b " + Quote + txtDBFile.Text + "." + IAppend + Quote
         Shell(DBCompactCmd, AppWinStyle.NormalFocus)
     End Sub
 
@@ -119,7 +119,7 @@ Public Class frmWMUtil1
                             MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If
-        DBRepairCmd = "esentutl /p " + P + txtDBFile.Text + P + " /g "
+        DBRepairCmd = "esentutl /p " + Quote + txtDBFile.Text + Quote + " /g "
         Shell(DBRepairCmd, AppWinStyle.NormalFocus)
     End Sub
 
