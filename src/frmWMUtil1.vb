@@ -209,8 +209,8 @@ Public Class frmWMUtil1
             MessageBox.Show("Invalid Database Name")
             Exit Sub
         End If
-        Dim Ptr As New IntPtr(0)
-        Dim Dir As New IntPtr(0)
+        Dim Ptr As IntPtr = IntPtr.Zero
+        Dim Dir As IntPtr = IntPtr.Zero
         ' The folder is cut out before any doubling, because Pos is an index into the undoubled
         ' path.
         MsgDir = Mid(DBPath2, 1, Pos - 1)
